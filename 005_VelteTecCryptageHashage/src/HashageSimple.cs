@@ -1,5 +1,7 @@
 using System;
 using System.Text;
+using System.Runtime.InteropServices;
+using System.Security;
 using System.Security.Cryptography;
 using VelteTec.Securite.DPAPI;
 
@@ -79,6 +81,36 @@ namespace VelteTec.Cryptage.Hashage
             }
 
 
+        }
+        /// <summary>
+        /// Crée une empreinte unique (HASH) à partir d'un mot de passe en SecureString, sur ses octets UTF-16
+        /// comme les deux autres surcharges.
+        /// </summary>
+        /// <param name="source">Le mot de passe.</param>
+        /// <returns>Le HASH en tableau d'octets.</returns>
+        public byte[] CreerHash(SecureString source)
+        {
+            IntPtr ptr = Marshal.SecureStringToGlobalAllocUnicode(source);
+            byte[] aConvertir = new byte[source.Length * 2];
+
+            try
+            {
+                Marshal.Copy(ptr, aConvertir, 0, aConvertir.Length);
+
+                return new SHA1CryptoServiceProvider().ComputeHash(aConvertir);
+            }
+            finally
+            {
+                Array.Clear(aConvertir, 0, aConvertir.Length);
+                Marshal.ZeroFreeGlobalAllocUnicode(ptr);
+            }
+        }
+
+        /// <summary>
+        /// Rien à libérer : chaque CreerHash efface ses tampons avant de rendre la main.
+        /// </summary>
+        public void Dispose()
+        {
         }
     }
 }

@@ -65,8 +65,8 @@ Public Class ClientTests
         Using f As New Form1()
             Cliquer(f, "Button6")
         End Using
-        Using cle As RegistryKey = Registry.CurrentUser.OpenSubKey(Outils.CLE)
-            Assert.Equal(8, cle.GetValueNames().Length)
+        Using valeurs As RegistryKey = Registry.CurrentUser.OpenSubKey(CLE)
+            Assert.Equal(8, valeurs.GetValueNames().Length)
         End Using
         Assert.Equal("VelteTec.Securite.Access.Role.RolesAccess", New WinReg().RetrouverChaine("NomClasseRole"))
     End Sub

@@ -1,4 +1,4 @@
-using System.Security.Cryptography;
+using VelteTec.Securite.DPAPI.Net;
 
 namespace VelteTec.Securite.DPAPI
 {
@@ -13,7 +13,7 @@ namespace VelteTec.Securite.DPAPI
         /// </summary>
         public static byte[] DeprotegerDonnees(byte[] donnees, int indicateurs)
         {
-            return ProtectedData.Unprotect(donnees, null, DataProtectionScope.CurrentUser);
+            return ProtectionDPAPIs.DeprotegerDonnees(donnees);
         }
     }
 }

@@ -37,7 +37,7 @@ Public NotInheritable Class Credentiel
     Private Shared Sub LibererDonneesSensibles()
         ' The fields are reset after freeing, so when Catch and Finally both call this, only the
         ' first call does any work.
-        If m_ptrPwd.ToInt32() <> 0 Then
+        If m_ptrPwd <> IntPtr.Zero Then
             ' FreeHGlobal does not clear the memory, so the password bytes are overwritten first.
             NativeMethods.ZeroMemory(m_ptrPwd, NativeMethods.MAX_PASSWORD)
             Marshal.FreeHGlobal(m_ptrPwd)
@@ -123,7 +123,7 @@ Public NotInheritable Class Credentiel
             ' text.
             NativeMethods.ZeroMemory(invalidPassword, NativeMethods.MAX_PASSWORD)
 
-            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, invalidPassword, NativeMethods.MAX_PASSWORD, cantidadSalvar, flg)
+            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, invalidPassword, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
             ' This is set before the result is checked, so the caller gets whatever user name the
             ' dialog left, even on cancel or failure.
             NomUtilisateur = user.ToString()
@@ -173,6 +173,10 @@ Public NotInheritable Class Credentiel
         Finally
             'Libère les données contenues en mémoire
             LibererDonneesSensibles()
+            If invalidPassword <> IntPtr.Zero Then
+                NativeMethods.ZeroMemory(invalidPassword, NativeMethods.MAX_PASSWORD)
+                Marshal.FreeHGlobal(invalidPassword)
+            End If
         End Try
     End Function
 
@@ -202,7 +206,7 @@ Public NotInheritable Class Credentiel
             m_ptrPwd = Marshal.AllocHGlobal(size)
             NativeMethods.ZeroMemory(m_ptrPwd, NativeMethods.MAX_PASSWORD)
 
-            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, m_ptrPwd, NativeMethods.MAX_PASSWORD, cantidadSalvar, flg)
+            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, m_ptrPwd, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
             userName = user.ToString()
 
             Select Case retorno

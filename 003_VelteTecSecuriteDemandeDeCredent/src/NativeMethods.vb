@@ -9,8 +9,8 @@ Imports System.Resources
 Module NativeMethods
 
     ''' <summary>
-    ''' MAX_PASSWORD is both the byte count allocated for the password and the limit passed to
-    ''' CredUI.
+    ''' MAX_PASSWORD is the byte count allocated for the password; CredUI is given half of it, as its
+    ''' limit counts UTF-16 characters, terminator included.
     ''' </summary>
     Friend Const MAX_USER_NAME As Integer = 100
     Friend Const MAX_PASSWORD As Integer = 100

@@ -171,11 +171,12 @@ Public Class AuthentificationAccess
 
                     conn.Open()
 
-                    ' ExecuteScalar returns Nothing when no row matches. If several employees
-                    ' share the last name, only the first row's hash is used.
+                    ' ExecuteScalar returns Nothing when no row matches, and DBNull when the row
+                    ' has no hash yet; both give Nothing. If several employees share the last
+                    ' name, only the first row's hash is used.
                     obj = cmd.ExecuteScalar()
 
-                    If Not (obj Is Nothing) Then
+                    If Not (obj Is Nothing OrElse IsDBNull(obj)) Then
 
                         ' The stored hash is base64 text, e.g. 44 characters decode to 32
                         ' bytes.

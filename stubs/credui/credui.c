@@ -4,8 +4,8 @@
  * It shows the caption and the message on the terminal (standard error) and reads the user name,
  * then the password, a line each, from standard input. An empty user name or the end of the input
  * is Annuler (ERROR_CANCELLED). Strings are UTF-16 with a NUL, cut to fit the caller's buffers as
- * the dialog's boxes would: the user name buffer holds userMax characters; the password buffer
- * is taken as passwordMax bytes, the size the caller allocates.
+ * the dialog's boxes would: the user name and password buffers hold userMax and passwordMax
+ * characters.
  */
 #include <stdio.h>
 #include <termios.h>
@@ -72,7 +72,7 @@ int CredUIPromptForCredentialsW(CREDUI_INFOW *info, const char *target, void *re
     if (lire(user, userMax) <= 0) return ERROR_CANCELLED;
     fputs("Mot de passe : ", stderr);
     if (terminal) { sans = avant; sans.c_lflag &= ~ECHO; tcsetattr(0, TCSANOW, &sans); }
-    n = lire(password, passwordMax / 2);
+    n = lire(password, passwordMax);
     if (terminal) { tcsetattr(0, TCSANOW, &avant); fputc('\n', stderr); }
     if (save) *save = 0;
     return n < 0 ? ERROR_CANCELLED : NO_ERROR;

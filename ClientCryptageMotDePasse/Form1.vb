@@ -24,19 +24,19 @@ Public Class Form1
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim bChaineAcrypter() As Byte = System.Text.Encoding.Unicode.GetBytes(Me.txtACrypter.Text)
-        Dim bChaine2() As Byte = ProtectionDPAPIs.ProtegerDonnees(bChaineAcrypter)
+        Dim bChaineCryptee() As Byte = ProtectionDPAPIs.ProtegerDonnees(bChaineAcrypter)
         ' Base64 lets the binary blob sit in a text box and be stored as a registry string.
-        Me.RichTextBox1.Text = Convert.ToBase64String(bChaine2)
+        Me.RichTextBox1.Text = Convert.ToBase64String(bChaineCryptee)
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         ' Throws FormatException if the box holds anything other than valid Base64.
-        Dim bChaine3() As Byte = Convert.FromBase64String(RichTextBox1.Text)
+        Dim bChaineCryptee() As Byte = Convert.FromBase64String(RichTextBox1.Text)
         ' DPAPI here is tied to the current Windows user, so text encrypted under another
         ' account will not decrypt.
-        Dim bChaine4() As Byte = ProtectionDPAPIs.DeprotegerDonnees(bChaine3)
+        Dim bChaineDecryptee() As Byte = ProtectionDPAPIs.DeprotegerDonnees(bChaineCryptee)
         ' Must use the same Unicode encoding as Button3, or the text comes back garbled.
-        Me.TextBox1.Text = System.Text.Encoding.Unicode.GetString(bChaine4)
+        Me.TextBox1.Text = System.Text.Encoding.Unicode.GetString(bChaineDecryptee)
     End Sub
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
@@ -114,24 +114,22 @@ Public Class Form1
 
             cn.Open()
 
-            Dim demd As System.Data.OleDb.OleDbCommand = cmd
-            demd.Connection = cn
-            demd.CommandText = strSQL
+            cmd.Connection = cn
+            cmd.CommandText = strSQL
             ' OleDb binds parameters by position, not by name, so these three must stay in the
             ' same order as the ? marks in strSQL.
-            demd.Parameters.AddWithValue("Hash", strPass)
+            cmd.Parameters.AddWithValue("Hash", strPass)
             ' ToString uses the current culture's date format, so the Expire column must
             ' accept that text.
-            demd.Parameters.AddWithValue("Expire", expire.ToString())
+            cmd.Parameters.AddWithValue("Expire", expire.ToString())
             ' A null user name is sent as an empty string so the parameter always has a value.
-            demd.Parameters.AddWithValue("LastName", If(Utilisateur, String.Empty))
+            cmd.Parameters.AddWithValue("LastName", If(Utilisateur, String.Empty))
             'Mise a jour
-            Dim i As Integer = demd.ExecuteNonQuery()
+            Dim i As Integer = cmd.ExecuteNonQuery()
             ' Checked only in Debug builds; in Release, a last name that matches no row
             ' updates nothing and reports nothing.
             Debug.Assert(i = 1, "Aucune ligne n'a été mise" _
                + " à jour")
-            demd = Nothing
 
         Finally
             ' Runs even if Open or the update throws. The command is disposed before the

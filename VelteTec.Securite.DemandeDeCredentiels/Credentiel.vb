@@ -19,7 +19,7 @@ Public NotInheritable Class Credentiel
     ''' Unmanaged password buffer used by OuvrirFenetreCredentiels2. Zero means there is nothing to
     ''' free.
     ''' </summary>
-    Private Shared m_ptrPwd As IntPtr = CType(0, IntPtr)
+    Private Shared m_ptrPwd As IntPtr = IntPtr.Zero
     ''' <summary>
     ''' Managed copy of that buffer. Nothing means it has already been wiped.
     ''' </summary>
@@ -41,7 +41,7 @@ Public NotInheritable Class Credentiel
             ' FreeHGlobal does not clear the memory, so the password bytes are overwritten first.
             NativeMethods.ZeroMemory(m_ptrPwd, NativeMethods.MAX_PASSWORD)
             Marshal.FreeHGlobal(m_ptrPwd)
-            m_ptrPwd = CType(0, IntPtr)
+            m_ptrPwd = IntPtr.Zero
         End If
 
         If m_bufTempo IsNot Nothing Then
@@ -95,10 +95,9 @@ Public NotInheritable Class Credentiel
         Dim registro As NativeMethods.CREDUI_INFO
         Dim retorno As NativeMethods.CredUIReturnCodes
         Dim cantidadSalvar As Integer = 0
-        Dim password As String = "ComptesNorthwindDemo"
+        Dim targetName As String = "ComptesNorthwindDemo"
         Dim user As New StringBuilder(NativeMethods.MAX_USER_NAME)
-        Dim invalidPassword As IntPtr
-        Dim size As IntPtr
+        Dim ptrPwd As IntPtr
         Dim flg As NativeMethods.CREDUI_FLAGS
         Dim b As Byte() = Nothing
         Dim ss As SecureString = Nothing
@@ -116,14 +115,12 @@ Public NotInheritable Class Credentiel
             ' treated as a generic credential rather than a Windows logon.
             flg = NativeMethods.CREDUI_FLAGS.DO_NOT_PERSIST Or NativeMethods.CREDUI_FLAGS.ALWAYS_SHOW_UI Or NativeMethods.CREDUI_FLAGS.GENERIC_CREDENTIALS
 
-            invalidPassword = System.IntPtr.Zero
-            size = New System.IntPtr(NativeMethods.MAX_PASSWORD)
-            invalidPassword = Marshal.AllocHGlobal(size)
+            ptrPwd = Marshal.AllocHGlobal(NativeMethods.MAX_PASSWORD)
             ' AllocHGlobal leaves old content in place. Zeroing guarantees a NUL after the typed
             ' text.
-            NativeMethods.ZeroMemory(invalidPassword, NativeMethods.MAX_PASSWORD)
+            NativeMethods.ZeroMemory(ptrPwd, NativeMethods.MAX_PASSWORD)
 
-            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, invalidPassword, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
+            retorno = NativeMethods.CredUIPromptForCredentials(registro, targetName, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, ptrPwd, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
             ' This is set before the result is checked, so the caller gets whatever user name the
             ' dialog left, even on cancel or failure.
             NomUtilisateur = user.ToString()
@@ -137,12 +134,12 @@ Public NotInheritable Class Credentiel
 
                     'On copie ce qui est en zone non managée
                     'pour le mettre en zone managée
-                    Marshal.Copy(invalidPassword, b, 0, NativeMethods.MAX_PASSWORD)
+                    Marshal.Copy(ptrPwd, b, 0, NativeMethods.MAX_PASSWORD)
 
                     ' The unmanaged copy is wiped and freed as soon as the managed copy exists.
-                    NativeMethods.ZeroMemory(invalidPassword, NativeMethods.MAX_PASSWORD)
-                    Marshal.FreeHGlobal(invalidPassword)
-                    invalidPassword = CType(0, IntPtr)
+                    NativeMethods.ZeroMemory(ptrPwd, NativeMethods.MAX_PASSWORD)
+                    Marshal.FreeHGlobal(ptrPwd)
+                    ptrPwd = IntPtr.Zero
 
                     ss = ConstruireSecureString(b)
 
@@ -154,11 +151,11 @@ Public NotInheritable Class Credentiel
                 Case NativeMethods.CredUIReturnCodes.ERROR_CANCELLED
                     ' Cancel and failure are both caught below, so the caller only receives
                     ' Nothing and cannot tell them apart.
-                    Throw New Exception((MESSAGE_ANNULE))
+                    Throw New Exception(MESSAGE_ANNULE)
 
                 Case Else
 
-                    Throw New Exception((MESSAGE_ERREUR_OUVERTURE_FENETRE))
+                    Throw New Exception(MESSAGE_ERREUR_OUVERTURE_FENETRE)
             End Select
 
         Catch ex As Exception
@@ -173,9 +170,9 @@ Public NotInheritable Class Credentiel
         Finally
             'Libère les données contenues en mémoire
             LibererDonneesSensibles()
-            If invalidPassword <> IntPtr.Zero Then
-                NativeMethods.ZeroMemory(invalidPassword, NativeMethods.MAX_PASSWORD)
-                Marshal.FreeHGlobal(invalidPassword)
+            If ptrPwd <> IntPtr.Zero Then
+                NativeMethods.ZeroMemory(ptrPwd, NativeMethods.MAX_PASSWORD)
+                Marshal.FreeHGlobal(ptrPwd)
             End If
         End Try
     End Function
@@ -184,9 +181,8 @@ Public NotInheritable Class Credentiel
         Dim registro As NativeMethods.CREDUI_INFO
         Dim retorno As NativeMethods.CredUIReturnCodes
         Dim cantidadSalvar As Integer = 0
-        Dim password As String = "ComptesNorthwindDemo"
+        Dim targetName As String = "ComptesNorthwindDemo"
         Dim user As New StringBuilder(NativeMethods.MAX_USER_NAME)
-        Dim size As IntPtr
         Dim flg As NativeMethods.CREDUI_FLAGS
         Dim b As Byte() = Nothing
         Dim longueur As Integer
@@ -201,12 +197,10 @@ Public NotInheritable Class Credentiel
 
             ' Shared fields are used instead of locals so that LibererDonneesSensibles can wipe
             ' them on every exit path.
-            m_ptrPwd = System.IntPtr.Zero
-            size = New IntPtr(NativeMethods.MAX_PASSWORD)
-            m_ptrPwd = Marshal.AllocHGlobal(size)
+            m_ptrPwd = Marshal.AllocHGlobal(NativeMethods.MAX_PASSWORD)
             NativeMethods.ZeroMemory(m_ptrPwd, NativeMethods.MAX_PASSWORD)
 
-            retorno = NativeMethods.CredUIPromptForCredentials(registro, password, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, m_ptrPwd, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
+            retorno = NativeMethods.CredUIPromptForCredentials(registro, targetName, IntPtr.Zero, 0, user, NativeMethods.MAX_USER_NAME, m_ptrPwd, NativeMethods.MAX_PASSWORD \ 2, cantidadSalvar, flg)
             userName = user.ToString()
 
             Select Case retorno
@@ -220,7 +214,7 @@ Public NotInheritable Class Credentiel
 
                     NativeMethods.ZeroMemory(m_ptrPwd, NativeMethods.MAX_PASSWORD)
                     Marshal.FreeHGlobal(m_ptrPwd)
-                    m_ptrPwd = CType(0, IntPtr)
+                    m_ptrPwd = IntPtr.Zero
 
                     ' The result holds the password's UTF-16 bytes without the terminator. "abc"
                     ' gives 6 bytes, and an empty password gives an empty array.
@@ -237,11 +231,11 @@ Public NotInheritable Class Credentiel
                 Case NativeMethods.CredUIReturnCodes.ERROR_CANCELLED
                     ' Unlike OuvrirFenetreCredentiels, cancel and failure reach the caller as a
                     ' SecurityException.
-                    Throw New SecurityException((MESSAGE_ANNULE))
+                    Throw New SecurityException(MESSAGE_ANNULE)
 
                 Case Else
 
-                    Throw New SecurityException((MESSAGE_ERREUR_OUVERTURE_FENETRE))
+                    Throw New SecurityException(MESSAGE_ERREUR_OUVERTURE_FENETRE)
             End Select
 
         Catch

@@ -25,7 +25,7 @@ Module NativeMethods
     ''' Unicode selects the W entry point. The password goes to a raw pointer so it never becomes a
     ''' managed String. reserved1 must be IntPtr.Zero, and iError 0 means no earlier error is shown.
     ''' </summary>
-    Friend Declare Unicode Function CredUIPromptForCredentials Lib "credui" Alias "CredUIPromptForCredentialsW" (ByRef creditUR As NativeMethods.CREDUI_INFO, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef targetName As String, ByVal reserved1 As IntPtr, ByVal iError As Integer, ByVal userName As StringBuilder, ByVal maxUserName As Integer, ByVal password As IntPtr, ByVal maxPassword As Integer, ByRef iSave As Integer, ByVal flags As NativeMethods.CREDUI_FLAGS) As NativeMethods.CredUIReturnCodes
+    Friend Declare Unicode Function CredUIPromptForCredentials Lib "credui" Alias "CredUIPromptForCredentialsW" (ByRef uiInfo As NativeMethods.CREDUI_INFO, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef targetName As String, ByVal reserved1 As IntPtr, ByVal iError As Integer, ByVal userName As StringBuilder, ByVal maxUserName As Integer, ByVal password As IntPtr, ByVal maxPassword As Integer, ByRef iSave As Integer, ByVal flags As NativeMethods.CREDUI_FLAGS) As NativeMethods.CredUIReturnCodes
 
     <DllImport("Gdi32", CharSet:=CharSet.Auto, SetLastError:=True)>
     Friend Function DeleteObject(hObject As IntPtr) As Boolean

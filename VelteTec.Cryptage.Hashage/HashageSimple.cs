@@ -22,17 +22,17 @@ namespace VelteTec.Cryptage.Hashage
         {
             
             byte[] MDHash = null;           
-            byte[] Of;
-            SHA1CryptoServiceProvider md5;
+            byte[] octets;
+            SHA1CryptoServiceProvider sha1;
 
-            UnicodeEncoding cesU = new UnicodeEncoding();
+            UnicodeEncoding unicode = new UnicodeEncoding();
             //ENCODAGE DE LA VALEUR
-            Of = cesU.GetBytes(source);
+            octets = unicode.GetBytes(source);
 
             //CREER LE HASH
-            md5 = new SHA1CryptoServiceProvider();
+            sha1 = new SHA1CryptoServiceProvider();
 
-            MDHash = md5.ComputeHash(Of);
+            MDHash = sha1.ComputeHash(octets);
             //CONVERTIR EN CHAINE
             return Convert.ToBase64String(MDHash);
         }
@@ -48,16 +48,14 @@ namespace VelteTec.Cryptage.Hashage
 
             try
             {
-                SHA1CryptoServiceProvider md5;
+                SHA1CryptoServiceProvider sha1;
 
-                UnicodeEncoding cesU = new UnicodeEncoding();
-
-                md5 = new SHA1CryptoServiceProvider();
+                sha1 = new SHA1CryptoServiceProvider();
 
                 aConvertir = ProtectionAPI.DeprotegerDonnees(source, 65);
                source=null;
                 
-                MDHash = md5.ComputeHash(aConvertir);
+                MDHash = sha1.ComputeHash(aConvertir);
 
                 Array.Clear(aConvertir,0,aConvertir.Length);
                 aConvertir = null;

@@ -4,7 +4,7 @@ Public NotInheritable Class WinReg
 
     Implements IFournisseurChaine
 
-    Private m_cle As String = "Software\\VelteTec\\FournisseurChaine\\0.0.0.4\\"
+    Private m_cle As String = "Software\VelteTec\FournisseurChaine\0.0.0.4\"
 
     ''' <summary>
     ''' A value name absent from the key yields Nothing, not an empty string.
